@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Reads query results into a DataSet over the connection string that sqlcon holds when the
-''' query runs.
+''' query runs, on a connection of its own.
 ''' </summary>
 Public Class Mydata
 
@@ -11,8 +11,10 @@ Public Class Mydata
     ''' Fills the table tableName of ds with the rows of sql.
     ''' </summary>
     Public Sub GetDataset(ByVal ds As DataSet, ByVal sql As String, ByVal tableName As String, ByVal withSchema As Boolean)
-        Using adapter As New SqlClient.SqlDataAdapter(sql, sqlcon)
-            adapter.Fill(ds, tableName)
+        Using connection As SqlClient.SqlConnection = connExecute.OpenConnection()
+            Using adapter As New SqlClient.SqlDataAdapter(sql, connection)
+                adapter.Fill(ds, tableName)
+            End Using
         End Using
     End Sub
 End Class

@@ -9,17 +9,22 @@ Public Class connExecute
     Private cmd As SqlClient.SqlCommand
     Private tran As SqlClient.SqlTransaction
 
+    ''' <summary>
+    ''' An open connection on sqlcon, outside SqlClient's pool: a pool replays a failed login for
+    ''' a while, so the database that CkAddTable has just made could not be opened.
+    ''' </summary>
+    Friend Shared Function OpenConnection() As SqlClient.SqlConnection
+        OpenConnection = New SqlClient.SqlConnection(sqlcon & ";Pooling=false")
+        OpenConnection.Open()
+    End Function
+
     Public Sub BeginTransaction()
-        conn = New SqlClient.SqlConnection(sqlcon)
-        conn.Open()
+        conn = OpenConnection()
         tran = conn.BeginTransaction()
     End Sub
 
     Public Sub cmdConnection()
-        If conn Is Nothing Then
-            conn = New SqlClient.SqlConnection(sqlcon)
-            conn.Open()
-        End If
+        If conn Is Nothing Then conn = OpenConnection()
         cmd = New SqlClient.SqlCommand(sqlStr, conn)
     End Sub
 
