@@ -4,6 +4,10 @@
 ''' </summary>
 Public Class Mydata
 
+    ''' <summary>
+    ''' The database type and the text that the callers pass are not read: every query goes to SQL
+    ''' Server over sqlcon.
+    ''' </summary>
     Public Sub New(ByVal typeDatabase As Byte, ByVal connectionText As String)
     End Sub
 

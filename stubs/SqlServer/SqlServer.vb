@@ -63,7 +63,7 @@ Class Session
     Private ReadOnly client As TcpClient
     Private ReadOnly stream As NetworkStream
     Private ReadOnly answer As New MemoryStream
-    Private ReadOnly w As New BinaryWriter(answer, Encoding.Unicode)
+    Private ReadOnly writer As New BinaryWriter(answer, Encoding.Unicode)
     Private databaseName As String
     Private tran As SqliteTransaction
     Private transactionCount As Long
@@ -82,8 +82,7 @@ Class Session
                     Select Case type
                         Case &H12 : PreLogin()
                         Case &H10 : Login(request)
-                        Case &H1 : Dim start As Integer = BitConverter.ToInt32(request, 0)
-                            Execute(Encoding.Unicode.GetString(request, start, request.Length - start), New List(Of SqliteParameter))
+                        Case &H1 : Batch(request)
                         Case &H3 : Rpc(request)
                         Case &HE : TransactionRequest(request)
                         Case Else : Fail(50000, 16, "Request type " & type & " is not served.")
@@ -127,7 +126,7 @@ Class Session
 
     ''' <summary>Sends the answer as tabular result packets of at most 4096 bytes.</summary>
     Private Sub Send()
-        w.Flush()
+        writer.Flush()
         Dim data() As Byte = answer.ToArray()
         answer.SetLength(0)
         Dim offset As Integer = 0
@@ -144,7 +143,7 @@ Class Session
 
     ''' <summary>VERSION 11.0 and ENCRYPTION 2 (not supported), so that no encryption is used.</summary>
     Private Sub PreLogin()
-        w.Write(New Byte() {0, 0, 11, 0, 6, 1, 0, 17, 0, 1, &HFF, 11, 0, 0, 0, 0, 0, 2})
+        writer.Write(New Byte() {0, 0, 11, 0, 6, 1, 0, 17, 0, 1, &HFF, 11, 0, 0, 0, 0, 0, 2})
     End Sub
 
     Private Sub Login(ByVal request() As Byte)
@@ -163,13 +162,19 @@ Class Session
             EnvChange(1, BVarChar(databaseName), BVarChar("master"))
             EnvChange(7, BVarByte(Collation), BVarByte({}))
             Dim name() As Byte = BVarChar("SqlServer")
-            w.Write(CByte(&HAD))
-            w.Write(CUShort(name.Length + 9))
-            w.Write(New Byte() {1, &H74, 0, 0, 4})
-            w.Write(name)
-            w.Write(New Byte() {11, 0, 0, 0})
+            writer.Write(CByte(&HAD))
+            writer.Write(CUShort(name.Length + 9))
+            writer.Write(New Byte() {1, &H74, 0, 0, 4})
+            writer.Write(name)
+            writer.Write(New Byte() {11, 0, 0, 0})
             Done(0, 0)
         End If
+    End Sub
+
+    ''' <summary>Runs a SQL batch: the text after ALL_HEADERS.</summary>
+    Private Sub Batch(ByVal request() As Byte)
+        Dim start As Integer = BitConverter.ToInt32(request, 0)
+        Execute(Encoding.Unicode.GetString(request, start, request.Length - start), New List(Of SqliteParameter))
     End Sub
 
     ''' <summary>Runs sp_executesql: the statement, its parameter list, then its values.</summary>
@@ -236,7 +241,7 @@ Class Session
 
     ''' <summary>
     ''' CREATE and DROP DATABASE make and delete the file; other SQL runs on SQLite once the T-SQL
-    ''' words that it lacks (CLUSTERED, ON [PRIMARY]) are taken out.
+    ''' words that SQLite lacks (CLUSTERED, ON [PRIMARY]) are taken out.
     ''' </summary>
     Private Sub Execute(ByVal sql As String, ByVal values As List(Of SqliteParameter))
         Dim database As Match = Regex.Match(sql, "^\s*(CREATE|DROP)\s+DATABASE\s+\[?(\w+)\]?\s*;?\s*$", RegexOptions.IgnoreCase)
@@ -252,6 +257,11 @@ Class Session
             Return
         End If
         If Not DatabaseThere() Then Return
+        ' T-SQL has no '?' placeholders, which SQLite would take, outside quotes.
+        If Regex.IsMatch(sql, "\?(?=([^']*'[^']*')*[^']*$)") Then
+            Fail(102, 15, "Incorrect syntax near '?'.")
+            Return
+        End If
         sql = Regex.Replace(sql, "\bCLUSTERED\b|\bON\s+\[PRIMARY\]", "", RegexOptions.IgnoreCase)
         Dim connection As SqliteConnection = If(tran Is Nothing, Connect(databaseName), tran.Connection)
         Try
@@ -275,8 +285,8 @@ Class Session
     ''' </summary>
     Private Sub SendRows(ByVal reader As SqliteDataReader)
         Dim kinds(reader.FieldCount - 1) As Byte
-        w.Write(CByte(&H81))
-        w.Write(CUShort(reader.FieldCount))
+        writer.Write(CByte(&H81))
+        writer.Write(CUShort(reader.FieldCount))
         For i As Integer = 0 To kinds.Length - 1
             Select Case Type.GetTypeCode(reader.GetFieldType(i))
                 Case TypeCode.Boolean, TypeCode.Byte, TypeCode.Int16, TypeCode.Int32, TypeCode.Int64 : kinds(i) = &H26
@@ -284,37 +294,37 @@ Class Session
                 Case TypeCode.DateTime : kinds(i) = &H6F
                 Case Else : kinds(i) = &HE7
             End Select
-            w.Write(0)
-            w.Write(CUShort(1))
-            w.Write(kinds(i))
+            writer.Write(0)
+            writer.Write(CUShort(1))
+            writer.Write(kinds(i))
             If kinds(i) = &HE7 Then
-                w.Write(CUShort(8000))
-                w.Write(Collation)
+                writer.Write(CUShort(8000))
+                writer.Write(Collation)
             Else
-                w.Write(CByte(8))
+                writer.Write(CByte(8))
             End If
-            w.Write(BVarChar(reader.GetName(i)))
+            writer.Write(BVarChar(reader.GetName(i)))
         Next
         Dim rows As Long = 0
         While reader.Read()
-            w.Write(CByte(&HD1))
+            writer.Write(CByte(&HD1))
             For i As Integer = 0 To kinds.Length - 1
                 If reader.IsDBNull(i) Then
-                    If kinds(i) = &HE7 Then w.Write(UShort.MaxValue) Else w.Write(CByte(0))
+                    If kinds(i) = &HE7 Then writer.Write(UShort.MaxValue) Else writer.Write(CByte(0))
                     Continue For
                 End If
-                If kinds(i) <> &HE7 Then w.Write(CByte(8))
+                If kinds(i) <> &HE7 Then writer.Write(CByte(8))
                 Select Case kinds(i)
-                    Case &H26 : w.Write(Convert.ToInt64(reader.GetValue(i)))
-                    Case &H6D : w.Write(Convert.ToDouble(reader.GetValue(i)))
+                    Case &H26 : writer.Write(Convert.ToInt64(reader.GetValue(i)))
+                    Case &H6D : writer.Write(Convert.ToDouble(reader.GetValue(i)))
                     Case &H6F
                         Dim value As DateTime = reader.GetDateTime(i)
-                        w.Write((value.Date - New DateTime(1900, 1, 1)).Days)
-                        w.Write(CUInt(value.TimeOfDay.TotalMilliseconds * 0.3))
+                        writer.Write((value.Date - New DateTime(1900, 1, 1)).Days)
+                        writer.Write(CUInt(value.TimeOfDay.TotalMilliseconds * 0.3))
                     Case Else
                         Dim text() As Byte = Encoding.Unicode.GetBytes(Convert.ToString(reader.GetValue(i), Globalization.CultureInfo.InvariantCulture))
-                        w.Write(CUShort(text.Length))
-                        w.Write(text)
+                        writer.Write(CUShort(text.Length))
+                        writer.Write(text)
                 End Select
             Next
             rows += 1
@@ -337,32 +347,32 @@ Class Session
 
     Private Sub Fail(ByVal number As Integer, ByVal severity As Byte, ByVal message As String)
         Dim server() As Byte = BVarChar("SqlServer")
-        w.Write(CByte(&HAA))
-        w.Write(CUShort(message.Length * 2 + server.Length + 13))
-        w.Write(number)
-        w.Write(CByte(1))
-        w.Write(severity)
-        w.Write(CUShort(message.Length))
-        w.Write(Encoding.Unicode.GetBytes(message))
-        w.Write(server)
-        w.Write(CByte(0))
-        w.Write(1)
+        writer.Write(CByte(&HAA))
+        writer.Write(CUShort(message.Length * 2 + server.Length + 13))
+        writer.Write(number)
+        writer.Write(CByte(1))
+        writer.Write(severity)
+        writer.Write(CUShort(message.Length))
+        writer.Write(Encoding.Unicode.GetBytes(message))
+        writer.Write(server)
+        writer.Write(CByte(0))
+        writer.Write(1)
         Done(2, 0)
     End Sub
 
     Private Sub EnvChange(ByVal type As Byte, ByVal newValue() As Byte, ByVal oldValue() As Byte)
-        w.Write(CByte(&HE3))
-        w.Write(CUShort(newValue.Length + oldValue.Length + 1))
-        w.Write(type)
-        w.Write(newValue)
-        w.Write(oldValue)
+        writer.Write(CByte(&HE3))
+        writer.Write(CUShort(newValue.Length + oldValue.Length + 1))
+        writer.Write(type)
+        writer.Write(newValue)
+        writer.Write(oldValue)
     End Sub
 
     Private Sub Done(ByVal status As UShort, ByVal count As Long)
-        w.Write(CByte(&HFD))
-        w.Write(status)
-        w.Write(CUShort(0))
-        w.Write(count)
+        writer.Write(CByte(&HFD))
+        writer.Write(status)
+        writer.Write(CUShort(0))
+        writer.Write(count)
     End Sub
 
     Private Shared Function BVarChar(ByVal value As String) As Byte()
