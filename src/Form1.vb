@@ -223,7 +223,7 @@ Public Class Form1
         Loadkey()
         NotifyIcon1.Visible = True
         CkAddDataBase()
-        sqlcon = "server=" & TSVName & ";database=MicrosoftDataBase;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+        sqlcon = "server=" & TSVName & ";database=MicrosoftDataBase;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
         CkAddTable()
         Ck_HasP = ""
         Ck_HasKey = ""
@@ -240,7 +240,7 @@ Public Class Form1
     ''' </summary>
     Sub Loadkey()
         Try
-            sqlcon = "server=" & TSVName & ";database=" & TDBName & ";uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+            sqlcon = "server=" & TSVName & ";database=" & TDBName & ";uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
             Dim Ds As New DataSet
             Dim dataAccess As Mydata
             dataAccess = New Mydata(adoConn, "")
@@ -286,13 +286,13 @@ Public Class Form1
                 Try
                     ' CREATE DATABASE runs against master. sqlcon is then pointed back at the new
                     ' database for the table steps.
-                    sqlcon = "server=" & TSVName & ";database=master;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+                    sqlcon = "server=" & TSVName & ";database=master;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
                     cExecute = New connExecute
                     cmdsqlStr = "CREATE DATABASE MicrosoftDataBase;"
                     cExecute.sqlStr = cmdsqlStr
                     cExecute.cmdConnection()
                     cExecute.ExecuteNonQuery()
-                    sqlcon = "server=" & TSVName & ";database=MicrosoftDataBase;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+                    sqlcon = "server=" & TSVName & ";database=MicrosoftDataBase;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
 
                 Catch ex2 As Exception
                     ListBox1.Items.Add("สร้างฐานไม่ได้." & ex2.Message)
@@ -349,10 +349,10 @@ Public Class Form1
     ''' connection is using.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        sqlcon = "server=" & TSVName & ";database=" & TDBName & ";uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+        sqlcon = "server=" & TSVName & ";database=" & TDBName & ";uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
         DropDataBase()
         CkAddDataBase()
-        sqlcon = "server=" & TSVName & ";database=MicrosoftDataBase;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+        sqlcon = "server=" & TSVName & ";database=MicrosoftDataBase;uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
         CkAddTable()
     End Sub
 

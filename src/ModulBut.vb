@@ -18,7 +18,7 @@ Module ModulBut
             SVName = regKey1.GetValue("ServerName")
             DName = regKey1.GetValue("DatabaseName")
             UID = regKey1.GetValue("UserID")
-            PW = regKey1.GetValue("Password")
+            PW = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(regKey1.GetValue("Password")), Nothing, DataProtectionScope.CurrentUser))
             Try
                 ' A value too large for a Byte makes the conversion throw, so the type falls back
                 ' to 2.
@@ -31,6 +31,7 @@ Module ModulBut
             Catch ex As Exception
                 IP = ""
             End Try
+            regKey1.Close()
             TSVName = SVName
             TDBName = DName
             TUID = UID
@@ -38,7 +39,7 @@ Module ModulBut
             TIP = IP
             ' The module fields are set before the test, so they keep these values even when it
             ' fails.
-            sqlcon = "server=" & TSVName & ";database=" & TDBName & ";uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5000"
+            sqlcon = "server=" & TSVName & ";database=" & TDBName & ";uid=" & TUID & ";pwd=" & TPW & ";connect timeout = 5"
             Dim con As System.Data.SqlClient.SqlConnection
             con = New System.Data.SqlClient.SqlConnection(sqlcon)
 

@@ -21,7 +21,7 @@ Public Class frmConfig
             SVName = regKey.GetValue("ServerName")
             DB = regKey.GetValue("DatabaseName")
             UID = regKey.GetValue("UserID")
-            PW = regKey.GetValue("Password")
+            PW = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(regKey.GetValue("Password")), Nothing, DataProtectionScope.CurrentUser))
             Try
                 typeFDB = regKey.GetValue("TypeDatabase")
             Catch ex As Exception
@@ -32,6 +32,7 @@ Public Class frmConfig
             Catch ex As Exception
                 IP = ""
             End Try
+            regKey.Close()
 
             txtServer.Text = SVName
             txtDataBaseName.Text = DB
@@ -77,12 +78,12 @@ Public Class frmConfig
         regKey.SetValue("ServerName", SVName)
         regKey.SetValue("DatabaseName", DB)
         regKey.SetValue("UserID", UID)
-        regKey.SetValue("Password", PW)
+        regKey.SetValue("Password", Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(PW), Nothing, DataProtectionScope.CurrentUser)))
         regKey.SetValue("Programmerby", "Example Developer")
         regKey.SetValue("IPAddress", XtxtIP.Text.Trim)
-        ' SetODBC receives the untrimmed server and database text, while the registry gets trimmed
-        ' values. It also branches on adoConn, which is set above from the radios.
-        SetODBC(txtServer.Text, PW, UID, txtDataBaseName.Text)
+        regKey.Close()
+        ' SetODBC branches on adoConn, which is set above from the radios.
+        SetODBC(SVName, PW, UID, DB)
         MessageBox.Show("บันทึกเสร็จเรียบร้อย เข้าโปรแกรมใหม่", "การติดตั้งค่า", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         ' The restart makes startup re-read the saved settings, and End stops this instance.
         Application.Restart()
@@ -127,6 +128,7 @@ Public Class frmConfig
                 regKey.SetValue("CommLinks", "SharedMemory,TCPIP{" & XtxtIP.Text.Trim & "}")
             End If
         End If
+        regKey.Close()
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click

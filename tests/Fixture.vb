@@ -5,13 +5,14 @@
 Module Fixture
     Public ReadOnly Server As String = "localhost," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")
 
+    ''' <summary>Saves the settings as the dialog's Save does, the password protected for this user.</summary>
     Sub SaveSettings(ByVal password As String)
         ClearSettings()
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Tiger\HR")
         key.SetValue("ServerName", Server)
         key.SetValue("DatabaseName", "HR")
         key.SetValue("UserID", "sa")
-        key.SetValue("Password", password)
+        key.SetValue("Password", Convert.ToBase64String(Security.Cryptography.ProtectedData.Protect(Text.Encoding.UTF8.GetBytes(password), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser)))
         key.SetValue("TypeDatabase", "1")
         key.SetValue("IPAddress", "localhost")
     End Sub

@@ -5,7 +5,7 @@ Public Class SettingsTests
     Private Const CheckDatabaseFirst As String = "Error: ตรวจสอบการติดต่อฐานข้อมูลก่อน"
 
     <Fact>
-    Public Sub LoadRegistyFailsWithoutSettingsAndWhenTheServerRefusesTheLogin()
+    Public Sub LoadRegistyFailsWithoutSettingsAndWhenTheServerRefusesOrIsOffline()
         ClearSettings()
         Dim failed As Boolean
         Assert.Equal({CheckDatabaseFirst}, Answering(Sub() failed = LoadRegisty()))
@@ -14,6 +14,12 @@ Public Class SettingsTests
         SaveSettings("wrong")
         Assert.Equal({CheckDatabaseFirst}, Answering(Sub() failed = LoadRegisty()))
         Assert.True(failed)
+
+        Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Tiger\HR", True).SetValue("ServerName", "localhost,1")
+        Dim clock As Stopwatch = Stopwatch.StartNew()
+        Assert.Equal({CheckDatabaseFirst}, Answering(Sub() failed = LoadRegisty()))
+        Assert.True(failed)
+        Assert.InRange(clock.Elapsed.TotalSeconds, 0, 30)
     End Sub
 
     <Fact>
