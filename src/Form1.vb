@@ -251,7 +251,6 @@ Public Class Form1
                 keyCompany = keyCompany.Trim.Split("-"c)(0)
             End If
             Ds.Dispose()
-            Ds.Dispose()
         Catch ex As Exception
             keyCompany = ""
         End Try
