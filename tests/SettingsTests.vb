@@ -1,6 +1,6 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>Jobs 1 to 5: the start without working settings, and the settings dialog.</summary>
+''' <summary>The start without working settings, and the settings dialog.</summary>
 Public Class SettingsTests
     Private Const CheckDatabaseFirst As String = "Error: ตรวจสอบการติดต่อฐานข้อมูลก่อน"
 

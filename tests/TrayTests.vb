@@ -14,7 +14,7 @@ Public Class MainDatabase
 End Class
 
 ''' <summary>
-''' Jobs 6 to 11: the tray program started with good settings and first activated, as the window
+''' The tray program started with good settings and first activated, as the window
 ''' manager does; no key is attached.
 ''' </summary>
 Public Class TrayTests
